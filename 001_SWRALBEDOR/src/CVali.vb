@@ -64,5 +64,12 @@ Friend Class CVali
             End If
         End Get
     End Property
+
+    ''' <summary>
+    ''' True when sID is this Vali's ID, as a saved link holds it.
+    ''' </summary>
+    Public Function HasParameter(ByVal sID As String) As Boolean
+        Return iID.ToString() = sID
+    End Function
 End Class
 End Namespace

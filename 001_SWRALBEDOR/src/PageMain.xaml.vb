@@ -80,10 +80,10 @@ Public Class PageMain
         ' panel is always re-enabled at the end.
         IsEnabled = False
         CProgress.GetInstance.InitialiseProgress("Populating model parameters..", 0, True)
-        StartTransaction()
 
         'Get a reference to models extension
         CADModelExtension = CADModelObject.Extension
+        StartTransaction()
 
         'Get the name 
         strActiveModelName = CADModelObject.GetTitle

@@ -42,7 +42,7 @@ End Property
 Public Shared Sub RegisterFunction(ByVal t As Type)
     Dim SWattr As SwAddinAttribute = Nothing
 
-    Dim SWattrs() As Object = Attribute.GetCustomAttributes(GetType(SwAddin), GetType(SwAddinAttribute))
+    Dim SWattrs() As Object = System.Attribute.GetCustomAttributes(GetType(SwAddin), GetType(SwAddinAttribute))
 
     ' With no SwAddinAttribute, SWattr stays Nothing and the Description write below throws
     ' NullReferenceException after the HKLM key already exists.
@@ -216,6 +216,27 @@ Public Sub DetachEventHandlers()
         Next
     End If
 
+End Sub
+
+''' <summary>
+''' Joins the host's events to this add-in's SldWorks_* functions; DetachSWEvents takes them off.
+''' </summary>
+Sub AttachSWEvents()
+    AddHandler SWApp.ActiveDocChangeNotify, AddressOf SldWorks_ActiveDocChangeNotify
+    AddHandler SWApp.DocumentLoadNotify2, AddressOf SldWorks_DocumentLoadNotify2
+    AddHandler SWApp.FileNewNotify2, AddressOf SldWorks_FileNewNotify2
+    AddHandler SWApp.ActiveModelDocChangeNotify, AddressOf SldWorks_ActiveModelDocChangeNotify
+    AddHandler SWApp.FileOpenPostNotify, AddressOf SldWorks_FileOpenPostNotify
+    AddHandler SWApp.OnIdleNotify, AddressOf Sldworks_OnIdle
+End Sub
+
+Sub DetachSWEvents()
+    RemoveHandler SWApp.ActiveDocChangeNotify, AddressOf SldWorks_ActiveDocChangeNotify
+    RemoveHandler SWApp.DocumentLoadNotify2, AddressOf SldWorks_DocumentLoadNotify2
+    RemoveHandler SWApp.FileNewNotify2, AddressOf SldWorks_FileNewNotify2
+    RemoveHandler SWApp.ActiveModelDocChangeNotify, AddressOf SldWorks_ActiveModelDocChangeNotify
+    RemoveHandler SWApp.FileOpenPostNotify, AddressOf SldWorks_FileOpenPostNotify
+    RemoveHandler SWApp.OnIdleNotify, AddressOf Sldworks_OnIdle
 End Sub
 
 Public Sub AttachEventsToAllDocuments()

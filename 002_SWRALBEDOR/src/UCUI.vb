@@ -2,6 +2,8 @@ Imports RALBEDOR_UI
 Imports SolidWorks.Interop.sldworks
 
 Partial Public Class UCUI
+    Private oUC As PageMain
+
     Public Sub New()
         ' This call is required by the designer.
         InitializeComponent()
