@@ -115,7 +115,7 @@ Friend Class CDimension
                     ReferenceValisCollection = (From x In MObjects.oValisCollection Where x.StartsNameWith(SelectedValiName)).ToList
 
                     If ReferenceValisCollection IsNot Nothing Then
-                        If ReferenceValisCollection.Count > 0 Then
+                        If oValis.Count > 0 Then
                             ReferenceValiParameter = ReferenceValisCollection(0).ID
                         Else
                             ReferenceValiParameter = ""
@@ -145,7 +145,7 @@ Friend Class CDimension
                 If Not String.IsNullOrEmpty(ReferenceValiParameter) Then
                     ReferenceValisCollection = (From x In MObjects.oValisCollection Where x.HasParameter(ReferenceValiParameter)).ToList
                     If ReferenceValisCollection IsNot Nothing Then
-                        If ReferenceValisCollection.Count > 0 Then
+                        If oValis.Count > 0 Then
                             SelectedValiName = ReferenceValisCollection(0).Name
                         Else
                             SelectedValiName = ""

@@ -1,5 +1,5 @@
 ' Stand-in for SolidWorks (the CAD host), which cannot be had here: display dimensions and the
-' dimensions they show, with one value per configuration.
+' dimensions they show, with one value per configuration of the document that holds them.
 
 Imports SolidWorks.Interop.swconst
 
@@ -42,6 +42,11 @@ Namespace SolidWorks.Interop.sldworks
         ''' same unit for system and user values.
         ''' </summary>
         Public ReadOnly Values As New Dictionary(Of String, Double)
+        ''' <summary>
+        ''' The component the dimension is reached through, whose referenced configuration then
+        ''' holds the user value; Nothing for a dimension of the document itself.
+        ''' </summary>
+        Public Component As Component2
 
         Public Function GetNameForSelection() As String
             Return NameForSelection
@@ -64,19 +69,30 @@ Namespace SolidWorks.Interop.sldworks
         End Function
 
         ''' <summary>
-        ''' The value in the active configuration of the document.
+        ''' The value in the configuration that applies in the document (see UserConfigurationName).
         ''' </summary>
         Public Function GetUserValueIn(Document As Object) As Double
-            Return ValueIn(ActiveConfigurationName(Document))
+            Return ValueIn(UserConfigurationName(Document))
         End Function
 
         ''' <summary>
-        ''' Sets the value in the active configuration of the document, the only option the add-in
-        ''' uses.
+        ''' Sets the value in the configuration that applies in the document, the only option the
+        ''' add-in uses.
         ''' </summary>
         Public Sub SetUserValueIn2(Document As Object, NewValue As Double, WhichConfigurations As Integer)
-            Values(ActiveConfigurationName(Document)) = NewValue
+            Values(UserConfigurationName(Document)) = NewValue
         End Sub
+
+        ''' <summary>
+        ''' The configuration the component references, or for a dimension of the document itself
+        ''' the document's active configuration.
+        ''' </summary>
+        Private Function UserConfigurationName(Document As Object) As String
+            If Component IsNot Nothing Then
+                Return Component.ReferencedConfiguration
+            End If
+            Return ActiveConfigurationName(Document)
+        End Function
 
         Private Function ValueIn(ConfigName As String) As Double
             Dim dValue As Double = 0

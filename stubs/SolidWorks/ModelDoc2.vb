@@ -41,7 +41,8 @@ Namespace SolidWorks.Interop.sldworks
         Public MassValues As MassProperty
 
         ''' <summary>
-        ''' A document with an owner adds itself to the owner's Documents.
+        ''' A document with an owner joins the owner's Documents when the owner's NewDocument or
+        ''' OpenDocument is called with it.
         ''' </summary>
         Protected Sub New(Owner As SldWorks, DocumentType As swDocumentTypes_e, Title As String, PathName As String)
             iDocumentType = DocumentType
@@ -49,10 +50,12 @@ Namespace SolidWorks.Interop.sldworks
             Me.Title = Title
             Me.PathName = PathName
             Extension = New ModelDocExtension(Me)
-            If oOwner IsNot Nothing Then
-                oOwner.Documents.Add(Me)
-            End If
         End Sub
+
+        ''' <summary>
+        ''' Raises the document's DestroyNotify2, as its owner does when closing it.
+        ''' </summary>
+        Friend MustOverride Sub RaiseDestroyNotify2(DestroyType As Integer)
 
         ''' <summary>
         ''' The document type, a swDocumentTypes_e value.
@@ -182,6 +185,10 @@ Namespace SolidWorks.Interop.sldworks
         Public ReadOnly Bodies As New List(Of Body2)
 
         Public Event DestroyNotify2(DestroyType As Integer)
+
+        Friend Overrides Sub RaiseDestroyNotify2(DestroyType As Integer)
+            RaiseEvent DestroyNotify2(DestroyType)
+        End Sub
         Public Event RegenPostNotify2(stopFeature As Object)
 
         Public Sub New(Owner As SldWorks, Title As String, PathName As String)
@@ -226,6 +233,10 @@ Namespace SolidWorks.Interop.sldworks
         Public ReadOnly Components As New List(Of Component2)
 
         Public Event DestroyNotify2(DestroyType As Integer)
+
+        Friend Overrides Sub RaiseDestroyNotify2(DestroyType As Integer)
+            RaiseEvent DestroyNotify2(DestroyType)
+        End Sub
         Public Event RegenPostNotify2(stopFeature As Object)
 
         Public Sub New(Owner As SldWorks, Title As String, PathName As String)
@@ -289,6 +300,10 @@ Namespace SolidWorks.Interop.sldworks
         Inherits ModelDoc2
 
         Public Event DestroyNotify2(DestroyType As Integer)
+
+        Friend Overrides Sub RaiseDestroyNotify2(DestroyType As Integer)
+            RaiseEvent DestroyNotify2(DestroyType)
+        End Sub
 
         Public Sub New(Owner As SldWorks, Title As String, PathName As String)
             MyBase.New(Owner, swDocumentTypes_e.swDocDRAWING, Title, PathName)

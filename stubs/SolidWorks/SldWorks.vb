@@ -6,8 +6,8 @@ Namespace SolidWorks.Interop.sldworks
     Public Class SldWorks
 
         ''' <summary>
-        ''' The open documents, in opening order. A document made with this host as its owner adds
-        ''' itself here.
+        ''' The open documents, in opening order; NewDocument and OpenDocument add them, CloseDocument
+        ''' takes them out.
         ''' </summary>
         Public ReadOnly Documents As New List(Of ModelDoc2)
 
@@ -141,6 +141,57 @@ Namespace SolidWorks.Interop.sldworks
                                     Dim oHandler As [Delegate] = DirectCast(CObj(oItem), [Delegate])
                                     Return oHandler.Equals(value) OrElse (value.Target IsNot Nothing AndAlso oHandler.Target Is value.Target)
                                 End Function)
+        End Sub
+
+        ''' <summary>
+        ''' The user makes a new document, made with this host as its owner: it joins the open
+        ''' documents, FileNewNotify2 tells of it and it becomes the active document.
+        ''' </summary>
+        Public Sub NewDocument(Document As ModelDoc2, TemplateName As String)
+            Documents.Add(Document)
+            RaiseEvent FileNewNotify2(Document, Document.GetType(), TemplateName)
+            ActivateDocument(Document)
+        End Sub
+
+        ''' <summary>
+        ''' The user opens a document, made with this host as its owner: it joins the open documents,
+        ''' DocumentLoadNotify2 and FileOpenPostNotify tell of it and it becomes the active document.
+        ''' </summary>
+        Public Sub OpenDocument(Document As ModelDoc2)
+            Documents.Add(Document)
+            RaiseEvent DocumentLoadNotify2(Document.Title, Document.PathName)
+            RaiseEvent FileOpenPostNotify(Document.PathName)
+            ActivateDocument(Document)
+        End Sub
+
+        ''' <summary>
+        ''' The user makes a document (or none) the active one.
+        ''' </summary>
+        Public Sub ActivateDocument(Document As ModelDoc2)
+            ActiveDoc = Document
+            RaiseEvent ActiveDocChangeNotify()
+            RaiseEvent ActiveModelDocChangeNotify()
+        End Sub
+
+        ''' <summary>
+        ''' The user closes a document: its DestroyNotify2 (type 0, destroyed), it leaves the open
+        ''' documents, FileCloseNotify tells its path (reason 0, closed) and, when it was the active
+        ''' one, the last open document (or none) becomes active.
+        ''' </summary>
+        Public Sub CloseDocument(Document As ModelDoc2)
+            Document.RaiseDestroyNotify2(0)
+            Documents.Remove(Document)
+            RaiseEvent FileCloseNotify(Document.PathName, 0)
+            If ActiveDoc Is Document Then
+                ActivateDocument(Documents.LastOrDefault())
+            End If
+        End Sub
+
+        ''' <summary>
+        ''' The host has nothing to do.
+        ''' </summary>
+        Public Sub Idle()
+            RaiseEvent OnIdleNotify()
         End Sub
 
         ''' <summary>
