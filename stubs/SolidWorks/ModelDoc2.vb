@@ -53,9 +53,14 @@ Namespace SolidWorks.Interop.sldworks
         End Sub
 
         ''' <summary>
-        ''' Raises the document's DestroyNotify2, as its owner does when closing it.
+        ''' Declared here for PartDoc, AssemblyDoc and DrawingDoc alike; the owner raises it when
+        ''' closing the document.
         ''' </summary>
-        Friend MustOverride Sub RaiseDestroyNotify2(DestroyType As Integer)
+        Public Event DestroyNotify2(DestroyType As Integer)
+
+        Friend Sub RaiseDestroyNotify2(DestroyType As Integer)
+            RaiseEvent DestroyNotify2(DestroyType)
+        End Sub
 
         ''' <summary>
         ''' The document type, a swDocumentTypes_e value.
@@ -184,11 +189,6 @@ Namespace SolidWorks.Interop.sldworks
         ''' </summary>
         Public ReadOnly Bodies As New List(Of Body2)
 
-        Public Event DestroyNotify2(DestroyType As Integer)
-
-        Friend Overrides Sub RaiseDestroyNotify2(DestroyType As Integer)
-            RaiseEvent DestroyNotify2(DestroyType)
-        End Sub
         Public Event RegenPostNotify2(stopFeature As Object)
 
         Public Sub New(Owner As SldWorks, Title As String, PathName As String)
@@ -232,11 +232,6 @@ Namespace SolidWorks.Interop.sldworks
         ''' </summary>
         Public ReadOnly Components As New List(Of Component2)
 
-        Public Event DestroyNotify2(DestroyType As Integer)
-
-        Friend Overrides Sub RaiseDestroyNotify2(DestroyType As Integer)
-            RaiseEvent DestroyNotify2(DestroyType)
-        End Sub
         Public Event RegenPostNotify2(stopFeature As Object)
 
         Public Sub New(Owner As SldWorks, Title As String, PathName As String)
@@ -298,12 +293,6 @@ Namespace SolidWorks.Interop.sldworks
 
     Public Class DrawingDoc
         Inherits ModelDoc2
-
-        Public Event DestroyNotify2(DestroyType As Integer)
-
-        Friend Overrides Sub RaiseDestroyNotify2(DestroyType As Integer)
-            RaiseEvent DestroyNotify2(DestroyType)
-        End Sub
 
         Public Sub New(Owner As SldWorks, Title As String, PathName As String)
             MyBase.New(Owner, swDocumentTypes_e.swDocDRAWING, Title, PathName)
