@@ -236,7 +236,8 @@ Friend Class CComponent
     ''' <summary>
     ''' Looks up the attribute once and caches it in SWAttribute; later calls do nothing while it is
     ''' set. On the root document it scans top-level features and their direct sub-features for an
-    ''' Attribute carrying the marker value. On a component it takes instance 0 of the definition
+    ''' Attribute carrying the marker value that is not hidden, since the attributes created on
+    ''' components are hidden. On a component it takes instance 0 of the definition
     ''' without checking the marker.
     ''' </summary>
     Private Sub PopulateRALBEDORAttributeFromModel()
@@ -254,7 +255,7 @@ Friend Class CComponent
                         While oSubFeat IsNot Nothing And Not bFound
                             If oSubFeat.GetTypeName2() = "Attribute" Then
                                 Dim oAttribute As Attribute = oSubFeat.GetSpecificFeature2()
-                                If IsThisRalbedorAttribute(oAttribute) Then
+                                If IsThisRalbedorAttribute(oAttribute) And Not oSubFeat.GetUIState(swUIStates_e.swIsHiddenInFeatureMgr) Then
                                     bFound = True
                                     SWAttribute = oSubFeat.GetSpecificFeature2()
                                 End If
@@ -264,7 +265,7 @@ Friend Class CComponent
 
                         If oFeat.GetTypeName2() = "Attribute" Then
                             Dim oAttribute As Attribute = oFeat.GetSpecificFeature2()
-                            If IsThisRalbedorAttribute(oAttribute) Then
+                            If IsThisRalbedorAttribute(oAttribute) And Not oFeat.GetUIState(swUIStates_e.swIsHiddenInFeatureMgr) Then
                                 bFound = True
                                 SWAttribute = oFeat.GetSpecificFeature2()
                             End If
@@ -431,8 +432,10 @@ Friend Class CComponent
             End If
         End If
         ' Earlier mass entries are removed first so that a rerun after a rebuild replaces them
-        ' instead of adding duplicates; dimension entries are kept.
+        ' instead of adding duplicates; dimension entries are kept, and the links of the removed
+        ' entries are given to the new entries of the same name at the end.
         If oMassProp IsNot Nothing Then
+            Dim oOldMassEntries As List(Of CDimension) = (From x In oDimensions Where x.IsMassProperty).ToList
             'Remove all existing mass properties
             RemoveAllMassProperties()
 
@@ -499,6 +502,14 @@ Friend Class CComponent
                 oDimensions.Add(New CDimension(Nothing, ActiveConfiguration, "", "Z-Iz", oPAI(2), "kg-m²", "kg*m^2", True, "Z-component of Principal axis of Inertia about Z-Axis in kg-m²"))
             End If
             oPAI = Nothing
+            ' The ID is set last, so it stays as linked even where the name picks another Vali.
+            For Each oOldEntry As CDimension In oOldMassEntries
+                Dim iIndex As Integer = -1
+                If Not String.IsNullOrEmpty(oOldEntry.ReferenceValiParameter) And DoesDimensionWithThisFullNameExist(oOldEntry.SelectionName, iIndex) Then
+                    oDimensions(iIndex).SelectedValiName = oOldEntry.SelectedValiName
+                    oDimensions(iIndex).ReferenceValiParameter = oOldEntry.ReferenceValiParameter
+                End If
+            Next
         End If
         oMassProp = Nothing
         ' Clears the selection in the document held by MObjects, which for a child is the
@@ -629,8 +640,10 @@ Friend Class CComponent
         End If
         ' Saving runs after all children have written their attributes. Only the root holds
         ' SWModelDoc, so only its save does anything, and SaveReferenced makes it write the
-        ' changed referenced documents too.
-        Save()
+        ' changed referenced documents too. A failed save of the root is shown on the status line.
+        If Not Save() And SWModelDoc IsNot Nothing Then
+            CProgress.GetInstance.UpdateProgress("Saving the model failed!!!")
+        End If
 
         If Err.Number Then
             Err.Clear()
@@ -647,9 +660,11 @@ Friend Class CComponent
         On Error Resume Next
 
         Dim strVal As String = ""
+        Dim bFirst As Boolean = True
         If oValisInfo IsNot Nothing And Not String.IsNullOrEmpty(strParamName) Then
             For Each oKeyValuePair As KeyValuePair(Of String, Dictionary(Of String, Object)) In oValisInfo
-                If String.IsNullOrEmpty(strVal) Then
+                If bFirst Then
+                    bFirst = False
                     strVal = oKeyValuePair.Value.Item(strParamName)
                 Else
                     strVal = strVal & ";" & oKeyValuePair.Value.Item(strParamName)
@@ -869,13 +884,12 @@ Friend Class CComponent
     End Property
 
     ''' <summary>
-    ''' Compares names without regard to case; a Nothing argument raises inside and the result is
-    ''' False.
+    ''' Compares names without regard to case; a Nothing argument gives False.
     ''' </summary>
     Public Function IsSame(ByRef oDocument As CComponent) As Boolean
         On Error Resume Next
         Dim bVal As Boolean = False
-        If UCase(ComponentName) = UCase(oDocument.ComponentName) Then
+        If oDocument IsNot Nothing AndAlso UCase(ComponentName) = UCase(oDocument.ComponentName) Then
             bVal = True
         End If
         If Err.Number Then
@@ -1111,7 +1125,7 @@ Friend Class CComponent
                     If SWModelDoc.Extension.ToolboxPartType <> 0 Then
                         bToolBoxPart = True
                     End If
-                ElseIf SWComponent IsNot Nothing Then
+                ElseIf SWComponent IsNot Nothing AndAlso SWComponent.GetModelDoc2() IsNot Nothing Then
                     If SWComponent.GetModelDoc2().Extension.ToolboxPartType <> swToolBoxPartType_e.swNotAToolboxPart Then
                         bToolBoxPart = True
                     End If

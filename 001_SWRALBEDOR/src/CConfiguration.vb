@@ -38,7 +38,7 @@ Friend Class CConfiguration
         On Error Resume Next
         Dim bReturnValue = False
         If oConfiguration IsNot Nothing And Me.SWConfiguration IsNot Nothing Then
-            If UCase(Me.SWConfiguration.Name) = UCase(oConfiguration.SWConfiguration.Name) Then
+            If UCase(Me.SWConfiguration.Name) = UCase(oConfiguration.Name) Then
                 bReturnValue = True
             End If
         End If

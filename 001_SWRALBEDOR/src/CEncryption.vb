@@ -28,7 +28,7 @@ Class CEncryption
                     cs.Write(clearBytes, 0, clearBytes.Length)
                     cs.Close()
                 End Using
-                strEncryptedPwd = Convert.ToBase64String(ms.ToArray())
+                strEncryptedPwd = Convert.ToBase64String(ProtectedData.Protect(ms.ToArray(), Nothing, DataProtectionScope.CurrentUser))
             End Using
         End Using
 
@@ -37,7 +37,7 @@ Class CEncryption
 
     Public Function Decrypt(EncryptedPwd As String) As String
         Dim strPassword As String = ""
-        Dim cipherBytes As Byte() = Convert.FromBase64String(EncryptedPwd)
+        Dim cipherBytes As Byte() = ProtectedData.Unprotect(Convert.FromBase64String(EncryptedPwd), Nothing, DataProtectionScope.CurrentUser)
 
         Using encryptor As Aes = Aes.Create()
             Dim pdb As New Rfc2898DeriveBytes(strEncryptionKey, New Byte() {&H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0})

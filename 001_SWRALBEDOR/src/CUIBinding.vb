@@ -177,13 +177,16 @@ Public Class CUIBinding
         End Get
         Set(value As System.Windows.Controls.DataGridLength)
             oColumnWidthName = value
-            ' The first assignment only holds the converted width for the next line and raises one
-            ' extra PropertyChanged with that interim value.
+            ' The first assignment holds the converted width; for a pixel width it is an interim
+            ' value for the lines below and raises one extra PropertyChanged.
             Me.GLColumnWidthComponentName = ConvertDataGridLengthToGridLength(Me.ColumnWidthName)
-            ' GLColumnWidthName is the DataGrid name column width less 21 pixels, and the next
-            ' line copies it to GLColumnWidthComponentName. A 150 px column gives 129 px for both.
-            Me.GLColumnWidthName = New Windows.GridLength(Me.GLColumnWidthComponentName.Value - 21, Windows.GridUnitType.Pixel)
-            Me.GLColumnWidthComponentName = New Windows.GridLength(Me.GLColumnWidthName.Value, Windows.GridUnitType.Pixel)
+            ' For a pixel width, GLColumnWidthName is the DataGrid name column width less 21 pixels,
+            ' at least 0, and the next line copies it to GLColumnWidthComponentName. A 150 px column
+            ' gives 129 px for both. A Star or Auto width leaves GLColumnWidthName as it was.
+            If Me.GLColumnWidthComponentName.IsAbsolute Then
+                Me.GLColumnWidthName = New Windows.GridLength(Math.Max(Me.GLColumnWidthComponentName.Value - 21, 0), Windows.GridUnitType.Pixel)
+                Me.GLColumnWidthComponentName = New Windows.GridLength(Me.GLColumnWidthName.Value, Windows.GridUnitType.Pixel)
+            End If
             RaiseEvent PropertyChanged(Me, New System.ComponentModel.PropertyChangedEventArgs(""))
         End Set
     End Property

@@ -270,6 +270,7 @@ Function AttachModelDocEventHandler(ByVal modDoc As ModelDoc2) As Boolean
                 modHandler = New DrawingEventHandler()
             Case Else
                 'Unsupported document type
+                Return False
         End Select
 
         ' Init must run before AttachEventHandlers, and the document is tracked only after both

@@ -98,6 +98,15 @@ Namespace SolidWorks.Interop.sldworks
             oUIStates(StateType) = Flag
         End Sub
 
+        ''' <summary>
+        ''' The state as last set; False when never set.
+        ''' </summary>
+        Public Function GetUIState(StateType As Integer) As Boolean
+            Dim bFlag As Boolean = False
+            oUIStates.TryGetValue(StateType, bFlag)
+            Return bFlag
+        End Function
+
     End Class
 
 End Namespace
