@@ -38,15 +38,15 @@ Public Class ConnectorTests
     End Function
 
     Private Sub Login()
-        Dim w As String = ""
-        Assert.True(CRalbedorConnector.GetInstance.Connect(strBaseURL, "ann", "pw-ann", w), w)
+        Dim strMessage As String = ""
+        Assert.True(CRalbedorConnector.GetInstance.Connect(strBaseURL, "ann", "pw-ann", strMessage), strMessage)
     End Sub
 
     <Fact>
     Public Sub Connect_RightPassword_KeepsUnexpiredResult()
-        Dim w As String = ""
-        Assert.True(CRalbedorConnector.GetInstance.Connect(strBaseURL, "ann", "pw-ann", w))
-        Assert.Equal("", w)
+        Dim strMessage As String = ""
+        Assert.True(CRalbedorConnector.GetInstance.Connect(strBaseURL, "ann", "pw-ann", strMessage))
+        Assert.Equal("", strMessage)
         Dim oResult As AuthenticationResult = CRalbedorConnector.GetInstance.GetAuthenticationResult
         Assert.NotNull(oResult)
         Assert.NotEqual("", oResult.access_token)
@@ -55,7 +55,7 @@ Public Class ConnectorTests
     End Sub
 
     ''' <summary>
-    ''' Each refusal follows a good login: the earlier result must be dropped, and w must say why.
+    ''' Each refusal follows a good login: the earlier result must be dropped, and the message must say why.
     ''' </summary>
     <Theory>
     <InlineData("pw-wrong", False, "The user name or password is incorrect.")>
@@ -65,13 +65,13 @@ Public Class ConnectorTests
         Login()
         Dim strURL As String = strBaseURL
         If bServerAway Then strURL = FreeLoopbackURL()
-        Dim w As String = ""
+        Dim strMessage As String = ""
 
-        Assert.False(CRalbedorConnector.GetInstance.Connect(strURL, "ann", sPassword, w))
+        Assert.False(CRalbedorConnector.GetInstance.Connect(strURL, "ann", sPassword, strMessage))
         If sReason Is Nothing Then
-            Assert.False(String.IsNullOrEmpty(w))
+            Assert.False(String.IsNullOrEmpty(strMessage))
         Else
-            Assert.Equal(sReason, w)
+            Assert.Equal(sReason, strMessage)
         End If
         Assert.Null(CRalbedorConnector.GetInstance.GetAuthenticationResult)
         ' Nor may the next call on the panel still list the earlier user's projects.

@@ -28,15 +28,15 @@ Friend Class CRalbedorConnector
     ''' <summary>
     ''' OAuth2 password grant on {base}/token. Any earlier result is dropped first, so after a failed
     ''' login GetAuthenticationResult is Nothing and later calls go out without a token. On a failure
-    ''' w is the server's error_description (or error), else the message of the failure.
+    ''' sMessage is the server's error_description (or error), else the message of the failure.
     ''' </summary>
-    Public Function Connect(ByVal sBaseURL As String, ByVal sUserName As String, ByVal sPassword As String, ByRef w As String) As Boolean
+    Public Function Connect(ByVal sBaseURL As String, ByVal sUserName As String, ByVal sPassword As String, ByRef sMessage As String) As Boolean
         oAuthenticationResult = Nothing
         strBaseURL = sBaseURL
-        w = ""
+        sMessage = ""
 
         If String.IsNullOrEmpty(sBaseURL) Or String.IsNullOrEmpty(sUserName) Or String.IsNullOrEmpty(sPassword) Then
-            w = "URL, user name and password are all needed."
+            sMessage = "URL, user name and password are all needed."
             Return False
         End If
 
@@ -44,14 +44,14 @@ Friend Class CRalbedorConnector
             Dim strBody As String = "grant_type=password&username=" & Uri.EscapeDataString(sUserName) & "&password=" & Uri.EscapeDataString(sPassword)
             Dim oResult As AuthenticationResult = JsonConvert.DeserializeObject(Of AuthenticationResult)(SendRequest("POST", "/token", strBody, "application/x-www-form-urlencoded"))
             If oResult Is Nothing OrElse String.IsNullOrEmpty(oResult.access_token) Then
-                w = "The server sent no token."
+                sMessage = "The server sent no token."
                 Return False
             End If
             oResult.Created = DateTime.Now
             oAuthenticationResult = oResult
             Return True
         Catch ex As Exception
-            w = ex.Message
+            sMessage = ex.Message
             Return False
         End Try
     End Function

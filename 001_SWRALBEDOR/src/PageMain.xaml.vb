@@ -164,9 +164,9 @@ Public Class PageMain
             CProgress.GetInstance.InitialiseProgress("Authenticating license..", 0, True)
             Dim bResult As Boolean = False
             Try
-                Dim w As String = ""
+                Dim strMessage As String = ""
                 ' The password is kept encrypted in settings and decrypted only for this call.
-                bResult = CRalbedorConnector.GetInstance.Connect(GetBaseURL(My.Settings.URL), My.Settings.USER_NAME, CEncryption.GetInstance.Decrypt(My.Settings.PASSWORD), w)
+                bResult = CRalbedorConnector.GetInstance.Connect(GetBaseURL(My.Settings.URL), My.Settings.USER_NAME, CEncryption.GetInstance.Decrypt(My.Settings.PASSWORD), strMessage)
             Catch ex As Exception
                 Err.Clear()
             End Try

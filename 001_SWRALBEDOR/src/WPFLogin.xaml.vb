@@ -17,8 +17,8 @@ Public Class WPFLogin
         End If
 
         CProgress.GetInstance.InitialiseProgress("Authenticating license..", 0, True)
-        Dim w As String = ""
-        If CRalbedorConnector.GetInstance.Connect(GetBaseURL(txtURL.Text), txtUserName.Text, txtPassword.Password, w) Then
+        Dim strMessage As String = ""
+        If CRalbedorConnector.GetInstance.Connect(GetBaseURL(txtURL.Text), txtUserName.Text, txtPassword.Password, strMessage) Then
             lblMessage.Text = ""
             My.Settings.URL = txtURL.Text
             My.Settings.USER_NAME = txtUserName.Text
@@ -33,7 +33,7 @@ Public Class WPFLogin
             CUIBinding.GetInstance().VisibilityOfLoginPage = Visibility.Collapsed
             CUIBinding.GetInstance().VisibilityOfLoadProjectsPage = Visibility.Visible
         Else
-            lblMessage.Text = w
+            lblMessage.Text = strMessage
             CProgress.GetInstance.UpdateProgress("Authentication failed!!!")
         End If
         CProgress.GetInstance.FinishProgress()
