@@ -189,7 +189,7 @@ Friend Class CComponent
                         ' and order; an index beyond a shorter list raises an error that On Error
                         ' Resume Next passes over.
                         For i As Integer = LBound(oDimensionParamList) To UBound(oDimensionParamList)
-                            If DoesDimensionWithThisFullNameExist(oDimensionParamList(i), iIndex) Then
+                            If DoesDimensionWithThisSelectionNameExist(oDimensionParamList(i), iIndex) Then
                                 oDimensions(iIndex).ReferenceValiParameter = oValiParamList(i)
                                 oDimensions(iIndex).SelectedValiName = oValiParamNameList(i)
                             End If
@@ -200,7 +200,7 @@ Friend Class CComponent
                     oValiParamNameList = Nothing
                 Else
                     Dim iIndex As Integer = -1
-                    If DoesDimensionWithThisFullNameExist(strAssignedDimensionName, iIndex) Then
+                    If DoesDimensionWithThisSelectionNameExist(strAssignedDimensionName, iIndex) Then
                         oDimensions(iIndex).ReferenceValiParameter = strAssignedValiID
                         oDimensions(iIndex).SelectedValiName = strAssignedValiName
                     End If
@@ -287,14 +287,14 @@ Friend Class CComponent
     ''' Finds the first entry whose SelectionName equals the given name. index keeps its passed
     ''' value when nothing matches; an empty name always returns False.
     ''' </summary>
-    Public Function DoesDimensionWithThisFullNameExist(ByVal strDimensionFullName As String, Optional ByRef index As Integer = -1) As Boolean
+    Public Function DoesDimensionWithThisSelectionNameExist(ByVal strSelectionName As String, Optional ByRef index As Integer = -1) As Boolean
         On Error Resume Next
 
         Dim bVal As Boolean = False
-        If Not String.IsNullOrEmpty(strDimensionFullName) And oDimensions IsNot Nothing Then
+        If Not String.IsNullOrEmpty(strSelectionName) And oDimensions IsNot Nothing Then
             Dim iNum As Integer = 0
             While iNum < oDimensions.Count And Not bVal
-                If oDimensions(iNum).SelectionName = strDimensionFullName Then
+                If oDimensions(iNum).SelectionName = strSelectionName Then
                     bVal = True
                     index = iNum
                 End If
@@ -375,18 +375,18 @@ Friend Class CComponent
         oDimensions.Clear()
         Dim oFeat As Feature = Nothing
         Dim oSubFeat As Feature = Nothing
-        Dim ooSubSubFeat As Feature = Nothing
+        Dim oSubSubFeat As Feature = Nothing
         If SWModelDoc IsNot Nothing Then
             oFeat = SWModelDoc.FirstFeature()
             While oFeat IsNot Nothing
                 oSubFeat = oFeat.GetFirstSubFeature()
                 While oSubFeat IsNot Nothing
-                    ooSubSubFeat = oSubFeat.GetFirstSubFeature()
-                    While ooSubSubFeat IsNot Nothing
+                    oSubSubFeat = oSubFeat.GetFirstSubFeature()
+                    While oSubSubFeat IsNot Nothing
                         ' Inner features are read before their parents; a dimension met again on a
                         ' parent is skipped by the FullName check.
-                        AddAllDimensionsOfThisFeature(ooSubSubFeat)
-                        ooSubSubFeat = ooSubSubFeat.GetNextSubFeature()
+                        AddAllDimensionsOfThisFeature(oSubSubFeat)
+                        oSubSubFeat = oSubSubFeat.GetNextSubFeature()
                     End While
                     AddAllDimensionsOfThisFeature(oSubFeat)
                     oSubFeat = oSubFeat.GetNextSubFeature()
@@ -399,10 +399,10 @@ Friend Class CComponent
             While oFeat IsNot Nothing
                 oSubFeat = oFeat.GetFirstSubFeature()
                 While oSubFeat IsNot Nothing
-                    ooSubSubFeat = oSubFeat.GetFirstSubFeature()
-                    While ooSubSubFeat IsNot Nothing
-                        AddAllDimensionsOfThisFeature(ooSubSubFeat)
-                        ooSubSubFeat = ooSubSubFeat.GetNextSubFeature()
+                    oSubSubFeat = oSubFeat.GetFirstSubFeature()
+                    While oSubSubFeat IsNot Nothing
+                        AddAllDimensionsOfThisFeature(oSubSubFeat)
+                        oSubSubFeat = oSubSubFeat.GetNextSubFeature()
                     End While
                     AddAllDimensionsOfThisFeature(oSubFeat)
                     oSubFeat = oSubFeat.GetNextSubFeature()
@@ -505,7 +505,7 @@ Friend Class CComponent
             ' The ID is set last, so it stays as linked even where the name picks another Vali.
             For Each oOldEntry As CDimension In oOldMassEntries
                 Dim iIndex As Integer = -1
-                If Not String.IsNullOrEmpty(oOldEntry.ReferenceValiParameter) And DoesDimensionWithThisFullNameExist(oOldEntry.SelectionName, iIndex) Then
+                If Not String.IsNullOrEmpty(oOldEntry.ReferenceValiParameter) And DoesDimensionWithThisSelectionNameExist(oOldEntry.SelectionName, iIndex) Then
                     oDimensions(iIndex).SelectedValiName = oOldEntry.SelectedValiName
                     oDimensions(iIndex).ReferenceValiParameter = oOldEntry.ReferenceValiParameter
                 End If
@@ -730,7 +730,7 @@ Friend Class CComponent
     End Sub
 
     ''' <summary>
-    ''' Compares by FullName, unlike DoesDimensionWithThisFullNameExist, which compares
+    ''' Compares by FullName, unlike DoesDimensionWithThisSelectionNameExist, which compares
     ''' SelectionName.
     ''' </summary>
     Public Function DoesThisDimensionExistInThisCollection(ByRef oDimension As Dimension) As Boolean

@@ -134,7 +134,7 @@ Friend Class CConfigurationCollection
     ''' <summary>
     ''' Returns Nothing when no configuration has this name.
     ''' </summary>
-    Public Function GetConfiguraionWithThisName(ByVal sConfigurationName As String) As CConfiguration
+    Public Function GetConfigurationWithThisName(ByVal sConfigurationName As String) As CConfiguration
         On Error Resume Next
         Dim iIndex = -1
         If Me.oList IsNot Nothing Then
