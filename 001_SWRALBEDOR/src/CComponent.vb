@@ -1122,7 +1122,7 @@ Friend Class CComponent
         Get
             If DocumentType() = swDocumentTypes_e.swDocPART Then
                 If SWModelDoc IsNot Nothing Then
-                    If SWModelDoc.Extension.ToolboxPartType <> 0 Then
+                    If SWModelDoc.Extension.ToolboxPartType <> swToolBoxPartType_e.swNotAToolboxPart Then
                         bToolBoxPart = True
                     End If
                 ElseIf SWComponent IsNot Nothing AndAlso SWComponent.GetModelDoc2() IsNot Nothing Then

@@ -62,12 +62,12 @@ Module MObjects
         ' With no active model, the previous units are kept (meters and radians at startup) and
         ' the strings are still built from them.
         If CADModelObject IsNot Nothing Then
-            Dim CustomUnits = (DirectCast(CADModelObject, ModelDoc2).GetUnits())
+            Dim CustomUnits = CADModelObject.GetUnits()
             ' Element 0 of the GetUnits array is the length unit.
             If CustomUnits IsNot Nothing Then LengthUnit = CType(CustomUnits(0), swLengthUnit_e)
             CustomUnits = Nothing
 
-            Dim AngleUnits = DirectCast(CADModelObject, ModelDoc2).GetAngularUnits
+            Dim AngleUnits = CADModelObject.GetAngularUnits
             If AngleUnits IsNot Nothing Then AngleUnit = CType(AngleUnits(0), swAngleUnit_e)
             AngleUnits = Nothing
 

@@ -115,7 +115,7 @@ Public Function ConnectToSW(ByVal ThisSW As Object, ByVal Cookie As Integer) As 
     'Setup callback info
     SWApp.SetAddinCallbackInfo(0, Me, addinID)
 
-    SwEventPtr = CType(SWApp, SldWorks)
+    SwEventPtr = SWApp
 
     ' Keys are ModelDoc2 objects and values are their DocumentEventHandler. The table must exist
     ' before AttachEventHandlers fills it.
@@ -282,7 +282,6 @@ Function AttachModelDocEventHandler(ByVal modDoc As ModelDoc2) As Boolean
 End Function
 
 Sub DetachModelEventHandler(ByVal modDoc As ModelDoc2)
-    Dim modHandler As DocumentEventHandler = CType(openDocs(modDoc), DocumentEventHandler)
     openDocs.Remove(modDoc)
     modDoc = Nothing
 End Sub
